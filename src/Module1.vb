@@ -59,8 +59,12 @@ Module Module1
     End Sub
 
     Public Sub Openning()
-        Console.WindowHeight = Console.LargestWindowHeight - 20
-        Console.SetWindowSize(80, 40)
+        Try
+            Console.WindowHeight = Console.LargestWindowHeight - 20
+            Console.SetWindowSize(80, 40)
+        Catch ex As NotSupportedException
+            '大きさを変えられない端末では、そのままの大きさで続ける
+        End Try
         Dim StartForm As Object = New Form1()
         Console.Title = "不等式 の 依頼 受 くん V1.01"
         Console.WriteLine()
