@@ -16,17 +16,17 @@ Module Module1
     Public WindowCommand As String
 
     '内部表現の左辺・右辺　表示式 (1:表示式 2:内部式)
-    Public MemLeftExp(31, 2) As String
+    Public MemLeftExp(33, 2) As String
     ''' <summary>
-    ''' Indexed by expression number, from 1 upward. Index 31 is Tekazu + 1, the last slot
-    ''' InitMemory clears.
+    ''' Indexed by expression number, from 1 upward. Index 33 is Tekazu + 3, the highest slot a
+    ''' step writes; InitMemory clears up to Tekazu + 1.
     ''' </summary>
-    Public MemRelation(31) As String
-    Public MemRightExp(31, 2) As String
+    Public MemRelation(33) As String
+    Public MemRightExp(33, 2) As String
     ''' <summary>
     ''' The command that produced each slot, as shown by "list".
     ''' </summary>
-    Public MemCommand(31) As String
+    Public MemCommand(33) As String
     ''' <summary>
     ''' Per problem: (n,1) is the left side, (n,2) the relation and (n,3) the right side. Answer(n)
     ''' is the expected solution, or "T" or "N".
@@ -118,7 +118,7 @@ Module Module1
                     Console.WriteLine("　慌てさせて ごめんなさい。")
                 End If
                 ' Past Tekazu steps the problem stops taking commands. The Mem arrays end at index
-                ' 31.
+                ' 33.
                 If MaxShikiNo > Tekazu Then
                     Console.WriteLine(vbCrLf & "依頼回数が予定の " & Tekazu & " 回を超えました。" & vbCrLf)
                     Dim Kotae As String
@@ -527,14 +527,14 @@ Module Module1
     ''' <summary>
     ''' m1 marks the expression and m2 the operand. With m1 first, "[1]へ3を+" gives "[1]+(3)"; for +
     ''' and - the operand is bracketed so that it keeps its own sign. With m2 first, "3を[1]へ+" gives
-    ''' "[1]+3". With neither marker present the text is returned unchanged.
+    ''' "[1]+3". Without both markers the text is returned unchanged.
     ''' </summary>
     Public Function TransOrderForm(ByVal ss As String, ByVal m1 As String, _
             ByVal m2 As String, ByVal Comm As String) As String
         Dim i1 As Integer, i2 As Integer, ss0 As String
         Dim ss3 As String
         i1 = InStr(1, ss, m1) : i2 = InStr(1, ss, m2)
-        If (i1 + i2) = 0 Then
+        If i1 = 0 Or i2 = 0 Then
             TransOrderForm = ss
         Else
             If i1 < i2 Then
@@ -723,9 +723,9 @@ Module Module1
         cikan = 0
         ' The first row is printed with L = 0 and no operator; the second row gets the operator
         ' and "）". The underline takes the width of the wider row.
-        ShikinoKagenHyoji("　", KbL, LRb, cikan)
+        ShikinoKagenHyoji("　", KbL, LRb, RelationHuhugou, cikan)
         cikaGen = cikan
-        ShikinoKagenHyoji(StrConv(Left(Comm, 1), VbStrConv.Lowercase Or VbStrConv.Wide), Lek, REk, cikan)
+        ShikinoKagenHyoji(StrConv(Left(Comm, 1), VbStrConv.Lowercase Or VbStrConv.Wide), Lek, REk, RelationHuhugou, cikan)
         If cikan < cikaGen Then cikan = cikaGen
         Hari = ""
         For S = 1 To cikan  '下線を引く
@@ -743,7 +743,7 @@ Module Module1
 
     '足す・引く式を表示し、表示した文字数を L に返す
     Public Function ShikinoKagenHyoji(ByVal Enzan As String, ByVal LeftExp As String, _
-            ByVal RightExp As String, ByRef L As Integer) As Integer
+            ByVal RightExp As String, ByVal Relation As String, ByRef L As Integer) As Integer
         Dim LeftS As String = "", LeftB As String = "", LeftK As String = ""
         Dim RightS As String = "", RightB As String = "", RightK As String = ""
         Dim hs As Boolean, hk As Boolean
@@ -753,7 +753,7 @@ Module Module1
         If hs Or hk Then
             LeftS = "　　" & LeftS & "   " & RightS
             Console.WriteLine(LeftS)
-            LeftB = "　　" & LeftB & " = " & RightB
+            LeftB = "　　" & LeftB & " " & Relation & " " & RightB
             Console.WriteLine(LeftB)
             If L = 0 Then
                 LeftK = "　　" & LeftK & "   " & RightK
@@ -763,10 +763,10 @@ Module Module1
                 Console.Write(LeftK)
             End If
         ElseIf L = 0 Then
-            LeftB = Enzan & "　" & LeftB & " = " & RightB
+            LeftB = Enzan & "　" & LeftB & " " & Relation & " " & RightB
             Console.WriteLine(LeftB)
         Else
-            LeftB = Enzan & "）" & LeftB & " = " & RightB
+            LeftB = Enzan & "）" & LeftB & " " & Relation & " " & RightB
             Console.Write(LeftB)
         End If
         L = ZENBytes(LeftB)
@@ -1873,7 +1873,7 @@ Module Module1
                     Dim stCurrentRowData() As String = TextFieldParser.ReadFields()
                     i2 = 1 ' 列の位置
                     For Each colVal As String In stCurrentRowData
-                        TransForm(colVal, " ", "", 1)
+                        colVal = TransForm(colVal, " ", "", 1)
                         ' 式表現の判定
                         Select Case i2
                             Case 1
