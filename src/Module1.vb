@@ -233,11 +233,12 @@ Module Module1
                     '後ろは [数字] だけのはずだ
                     spkNum = Mid(Comm, iMkc + 1, _
                         InStr(Comm, "]") - iMkc - 1)
-                    ' The number inside "[ ]" must be all digits and lie between 1 and i.
+                    ' The number inside "[ ]" must be all digits and lie between 1 and i - 1,
+                    ' since i is the next free slot.
                     KariComm = spkNum
                     CheckOperatorNum(KariComm)
                     KariShikiNo = Val(spkNum)
-                    If 0 < KariShikiNo And KariShikiNo <= i _
+                    If 0 < KariShikiNo And KariShikiNo < i _
                     And KariComm = "" Then
                         ' ShikinoKaGen fills slot i with the raw sum and slot i+1 with its
                         ' computed form, and advances i once. The label and the second increment
