@@ -2582,8 +2582,8 @@ Module Module1
         End If
         Seikai = StrConv(Console.ReadLine, VbStrConv.Lowercase Or VbStrConv.Narrow)
         ' The row just below the reply, where the verdict is printed after the number line is
-        ' redrawn.
-        a = Console.CursorTop + 1
+        ' redrawn; on the last row of the buffer it stays on that row.
+        a = Math.Min(Console.CursorTop + 1, Console.BufferHeight - 1)
         ' The input is already lower-cased, so the lower-case letters are the ones that match
         ' here.
         Select Case Seikai
