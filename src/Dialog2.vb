@@ -53,9 +53,8 @@ Public Class Dialog2
 
     'テキストボックスのテキストが変更されたので、
     'ラベルのテキストも更新する
-    Private Sub ShikibanComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShikiBanComboBox.SelectedIndexChanged
-        ' Only selection changes refresh the preview; text typed into either combo box does not
-        ' show until another handled change.
+    Private Sub ShikibanComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShikiBanComboBox.SelectedIndexChanged, ShikiBanComboBox.TextChanged
+        ' Text typed into either combo box refreshes the preview too, as a picked item does.
         IraiBunHyoji()
     End Sub
 
@@ -63,7 +62,7 @@ Public Class Dialog2
         IraiBunHyoji()
     End Sub
 
-    Private Sub IraiNaiyoComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles IraiNaiyoComboBox.SelectedIndexChanged
+    Private Sub IraiNaiyoComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles IraiNaiyoComboBox.SelectedIndexChanged, IraiNaiyoComboBox.TextChanged
         IraiBunHyoji()
     End Sub
 

@@ -38,10 +38,11 @@ Public Class Forms
         Assert.Equal("不定です。", Irai(Dlg, "1", "", "不定です。"))
         Assert.Equal("list", Irai(Dlg, "1", "", "list"))
         Assert.Equal(4, Dlg.ShikiBanComboBox.Items.Count)
-        ' 「OK」で、表示の依頼文がそのまま指示になる
+        ' 打ち込んだ番号も依頼文に入り、「OK」で、表示の依頼文がそのまま指示になる
         Irai(Dlg, "1", "3", "を足す。")
+        Dlg.ShikiBanComboBox.Text = "12"
         Dlg.OK_Button.PerformClick()
-        Assert.Equal("[1]式に3を足す。", WindowCommand)
+        Assert.Equal("[12]式に3を足す。", WindowCommand)
     End Sub
 
     <Fact>
