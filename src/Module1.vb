@@ -966,10 +966,11 @@ Module Module1
                     Next
                 End If
             Case "help"
-                Dim proc As New System.Diagnostics.Process
-                ' Opened through the shell, relative to the working directory.
-                proc.StartInfo.FileName = HelpHtmlFile
-                proc.Start()
+                Using proc As New System.Diagnostics.Process
+                    ' Opened through the shell, relative to the working directory.
+                    proc.StartInfo.FileName = HelpHtmlFile
+                    proc.Start()
+                End Using
             ' Rewritten as commands on expression 1, so they pass InnerCommandTest and reach
             ' CommandWork as T and N.
             Case "不定", "ふてい", "t", "不定で", "不定です"
@@ -1033,7 +1034,7 @@ Module Module1
                     Console.ForegroundColor = ConsoleColor.Magenta
                     Console.WriteLine(" [ " & ShikiNoFront & " ]式は、ありません。")
                     InnerCommandTest = False
-                Case Is < 0
+                Case Is < 1
                     Console.ForegroundColor = ConsoleColor.Magenta
                     Console.WriteLine(" 式番号に異常があります。")
                     InnerCommandTest = False
@@ -1056,8 +1057,9 @@ Module Module1
                                     Console.WriteLine(" 代入する式の指定がありません。")
                                     InnerCommandTest = False : Exit Select
                                 Else
-                                    ' The number between "I[" and "]".
-                                    Jyouken = Mid(Comm, 3, Len(Comm) - 3)
+                                    ' The number between "I[" and "]"; what is not a number reads as 0
+                                    ' and is refused below.
+                                    Jyouken = Val(Mid(Comm, 3, Len(Comm) - 3))
                                     If Jyouken < 1 Or Jyouken >= MaxShikiNo Then
                                         Console.ForegroundColor = ConsoleColor.Magenta
                                         Console.WriteLine(" 該当する [" & Jyouken & "]式 がありません。")
