@@ -20,7 +20,7 @@ Public Class Dialog2
         For i As Integer = 1 To MaxShikiNo - 1
             ShikiBanComboBox.Items.Add(i.ToString)
         Next
-        ShikiBanComboBox.Items.Add("".ToString)
+        ShikiBanComboBox.Items.Add("")
         ShikiBanComboBox.EndUpdate()
 
         'フォーカスコントロール
@@ -135,7 +135,7 @@ Public Class Dialog2
     End Sub
 
     'ダイアログボックスの終了操作
-    Private Sub Dialog1_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub Dialog2_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         Select Case ResultJudge
             Case "OK"
                 ' The previewed sentence is exactly what the main program receives.
