@@ -542,7 +542,6 @@ Module Module1
                 ss0 = Mid(ss, i1 + 1, i2 - i1 - 1)
                 If Comm = "+" Or Comm = "-" Then
                     ss3 = Left(ss, i1 - 1) & Comm & "(" & ss0 & ")"
-                    ss3 = Left(ss, i1 - 1) & Comm & "(" & ss0 & ")"
                 Else
                     ss3 = Left(ss, i1 - 1) & Comm & ss0
                 End If
@@ -660,7 +659,6 @@ Module Module1
         ss = TransForm(ss, "/", "", 1)
         ss = TransForm(ss, "(", "", 1)
         ss = TransForm(ss, ")", "", 1)
-        ss = TransForm(ss, "/", "", 1)
         ss = TransForm(ss, "[", "", 1)
         ss = TransForm(ss, "]", "", 1)
     End Sub
@@ -705,7 +703,6 @@ Module Module1
         ' the raw sum in slot i and its computed form in slot i+1, and leaves i at i+1.
         StrNum = InStr(Comm, "[")
         Komojisu = Val(Mid(Comm, StrNum + 1, InStr(Comm, "]") - StrNum - 1))
-        cikan = 0
         RelationHuhugou = MemRelation(ShikiNoFront)
         KbL = MemLeftExp(ShikiNoFront, 2)   '同じ計算をするために　[2] を通す必要あり。
         GtMotoExp = MemLeftExp(Komojisu, 2)
@@ -2265,7 +2262,6 @@ Module Module1
         islash = 0
         iMkc = 0 : iUbc = 0
         ipm = 0
-        HJ = 0
         For ii = 1 To Len(Exp)
             A = Mid(Exp, ii, 1)
             If (A = "＋" Or A = "－") And HJ > 0 Then ipm = ii
