@@ -994,8 +994,8 @@ Module Module1
     Public Function InnerCommandTest(ByVal Command As String, _
                 ByVal ShikiNoFront As Integer, ByVal Comm As String, _
                 ByVal i As Integer) As Boolean
-        Dim KariShikiNo As String
-        Dim KariComm As String
+        Dim PlusPoint As Integer
+        Dim MinusPoint As Integer
         Dim Jyouken As Integer
         InnerCommandTest = True
         If Right(Command, 1) = "T" Then
@@ -1094,9 +1094,9 @@ Module Module1
                             ' "*(2+x)", and is refused. A sign in position 2, as in "*-3", is
                             ' allowed.
                             If Left(Comm, 1) = "*" Or Left(Comm, 1) = "/" Then
-                                KariComm = InStr(3, Comm, "+")
-                                KariShikiNo = InStr(3, Comm, "-")
-                                If KariComm > 0 Or KariShikiNo > 0 Then
+                                PlusPoint = InStr(3, Comm, "+")
+                                MinusPoint = InStr(3, Comm, "-")
+                                If PlusPoint > 0 Or MinusPoint > 0 Then
                                     Console.ForegroundColor = ConsoleColor.Magenta
                                     If InStr(2, Comm, "(") > 0 Then
                                         Console.WriteLine(" カッコを取って 依頼してみてください。")
