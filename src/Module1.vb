@@ -2535,30 +2535,30 @@ Module Module1
     End Function
     '正解の 解の範囲(左か右か)を出題する。
     Public Sub Sucyokusen(ByVal Answer As String)
-        Dim ss3 As String, sspace As String, BoY As Integer, BoY2 As Integer
-        Dim iS5 As Integer, a As Integer, iS6 As Integer, BoY3 As Integer, BoY4 As Integer
+        Dim ss3 As String, KaiGawa As String, BoY As Integer, BoY2 As Integer
+        Dim HanteiTop As Integer, BoY3 As Integer, BoY4 As Integer
         Dim LineTop As Integer
-        Dim S As String, Seikai As String, KariS5 As Integer
+        Dim S As String, Seikai As String, FutogoPoint As Integer
         BoY = InStr(Answer, "＞") : BoY2 = InStr(Answer, "＜")
         BoY3 = InStr(Answer, "≧") : BoY4 = InStr(Answer, "≦")
         ' One relation sign is expected. ss3 is the part before it, and S is the part after it.
-        KariS5 = BoY + BoY2 + BoY3 + BoY4
-        ss3 = Left(Answer, KariS5 - 1)
-        S = Right(Answer, Len(Answer) - KariS5)
-        sspace = "R"
+        FutogoPoint = BoY + BoY2 + BoY3 + BoY4
+        ss3 = Left(Answer, FutogoPoint - 1)
+        S = Right(Answer, Len(Answer) - FutogoPoint)
+        KaiGawa = "R"
         Console.WriteLine(vbCrLf & "　　正解です。")
-        If BoY > 0 Or BoY3 > 0 Then sspace = "R"
-        If BoY2 > 0 Or BoY4 > 0 Then sspace = "L"
+        If BoY > 0 Or BoY3 > 0 Then KaiGawa = "R"
+        If BoY2 > 0 Or BoY4 > 0 Then KaiGawa = "L"
         ' If the part after the sign holds anything besides digits, "/", "+" and "-", the answer
         ' was written number first, as in "3≧x". The sides are swapped and the direction reversed,
-        ' so S is the boundary value and sspace the correct side. Both "x≦3" and "3≧x" give L.
+        ' so S is the boundary value and KaiGawa the correct side. Both "x≦3" and "3≧x" give L.
         Seikai = S : CheckOperatorNum(Seikai) '　一旦数のみにする
         Seikai = TransForm(Seikai, "/", "", 1) : Seikai = TransForm(Seikai, "+", "", 1)
         Seikai = TransForm(Seikai, "-", "", 1)
         If Seikai <> "" Then
             Seikai = S : S = ss3 : ss3 = Seikai
-            If BoY > 0 Or BoY3 > 0 Then sspace = "L"
-            If BoY2 > 0 Or BoY4 > 0 Then sspace = "R"
+            If BoY > 0 Or BoY3 > 0 Then KaiGawa = "L"
+            If BoY2 > 0 Or BoY4 > 0 Then KaiGawa = "R"
         End If
         Console.SetCursorPosition(24, Console.CursorTop)
         Console.WriteLine(S)
@@ -2581,7 +2581,7 @@ Module Module1
         Seikai = StrConv(Console.ReadLine, VbStrConv.Lowercase Or VbStrConv.Narrow)
         ' The row just below the reply, where the verdict is printed after the number line is
         ' redrawn; on the last row of the buffer it stays on that row.
-        a = Math.Min(Console.CursorTop + 1, Console.BufferHeight - 1)
+        HanteiTop = Math.Min(Console.CursorTop + 1, Console.BufferHeight - 1)
         ' The input is already lower-cased, so the lower-case letters are the ones that match
         ' here.
         Select Case Seikai
@@ -2590,42 +2590,40 @@ Module Module1
             Case "右", "みぎ", "R", "r", "right"
                 Seikai = "R"
         End Select
-        ' ConsoleColor 14 is Yellow and 6 is DarkYellow: the solution side is drawn in yellow, the
-        ' other side in dark yellow.
-        iS5 = 14 : iS6 = 6
+        ' The solution side is drawn in yellow, the other side in dark yellow.
         If Seikai = "L" Or Seikai = "R" Then
             Console.SetCursorPosition(10, LineTop)
             If BoY > 0 Or BoY2 > 0 Then
-                If sspace = "L" Then
-                    Console.ForegroundColor = iS5
+                If KaiGawa = "L" Then
+                    Console.ForegroundColor = ConsoleColor.Yellow
                     Console.Write("―――――――")
-                    Console.ForegroundColor = iS6
+                    Console.ForegroundColor = ConsoleColor.DarkYellow
                     Console.WriteLine("○・・・・・・・")
                 End If
-                If sspace = "R" Then
-                    Console.ForegroundColor = iS6
+                If KaiGawa = "R" Then
+                    Console.ForegroundColor = ConsoleColor.DarkYellow
                     Console.Write("・・・・・・・○")
-                    Console.ForegroundColor = iS5
+                    Console.ForegroundColor = ConsoleColor.Yellow
                     Console.WriteLine("―――――――")
                 End If
             End If
             If BoY3 > 0 Or BoY4 > 0 Then
-                If sspace = "L" Then
-                    Console.ForegroundColor = iS5
+                If KaiGawa = "L" Then
+                    Console.ForegroundColor = ConsoleColor.Yellow
                     Console.Write("―――――――●")
-                    Console.ForegroundColor = iS6
+                    Console.ForegroundColor = ConsoleColor.DarkYellow
                     Console.WriteLine("・・・・・・・")
                 End If
-                If sspace = "R" Then
-                    Console.ForegroundColor = iS6
+                If KaiGawa = "R" Then
+                    Console.ForegroundColor = ConsoleColor.DarkYellow
                     Console.Write("・・・・・・・")
-                    Console.ForegroundColor = iS5
+                    Console.ForegroundColor = ConsoleColor.Yellow
                     Console.WriteLine("●―――――――")
                 End If
             End If
 
-            Console.SetCursorPosition(0, a)
-            If Seikai = sspace Then
+            Console.SetCursorPosition(0, HanteiTop)
+            If Seikai = KaiGawa Then
                 If Seikai = "R" Then Seikai = "　〈 右 〉" Else Seikai = "　　〈 左 〉"
                 Console.ForegroundColor = ConsoleColor.Yellow
                 Console.WriteLine(" " & Seikai & "　その通りです。" & vbCrLf)
@@ -2635,7 +2633,7 @@ Module Module1
                 Console.WriteLine("　　残念、" & Seikai & "側です。" & vbCrLf)
             End If
         Else
-            Console.ForegroundColor = iS5
+            Console.ForegroundColor = ConsoleColor.Yellow
             Console.WriteLine("　　申し訳ありませんが [ " & Seikai & " ] の意味が分かりません。" & vbCrLf)
         End If
     End Sub
